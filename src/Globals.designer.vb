@@ -10,6 +10,8 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
  System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "10.0.0.0")> _
 Partial Friend NotInheritable Class Globals
     
+    Private Shared _ThisAddIn As ThisAddIn
+    
     Private Shared _factory As Microsoft.Office.Tools.Outlook.Factory
     
     Private Shared _ThisRibbonCollection As ThisRibbonCollection
@@ -61,29 +63,6 @@ Partial Friend NotInheritable Class Globals
                 _ThisFormRegionCollection = New ThisFormRegionCollection(ThisAddIn.GetFormRegions)
             End If
             Return _ThisFormRegionCollection
-        End Get
-    End Property
-End Class
-
-<System.Diagnostics.DebuggerNonUserCodeAttribute(), _
- System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "10.0.0.0")> _
-Friend NotInheritable Class ThisRibbonCollection
-    Inherits Microsoft.Office.Tools.Ribbon.RibbonCollectionBase
-    
-    Friend Sub New(ByVal factory As Microsoft.Office.Tools.Ribbon.RibbonFactory)
-        MyBase.New(factory)
-        
-    End Sub
-    
-    Default Friend ReadOnly Property Item(ByVal inspector As Outlook.Inspector) As ThisRibbonCollection
-        Get
-            Return Me.GetRibbonContextCollection(Of ThisRibbonCollection)(inspector)
-        End Get
-    End Property
-    
-    Default Friend ReadOnly Property Item(ByVal explorer As Outlook.Explorer) As ThisRibbonCollection
-        Get
-            Return Me.GetRibbonContextCollection(Of ThisRibbonCollection)(explorer)
         End Get
     End Property
 End Class

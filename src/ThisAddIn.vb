@@ -11,7 +11,7 @@ Public NotInheritable Class ThisAddIn
     Friend WithEvents CustomTaskPanes As Microsoft.Office.Tools.CustomTaskPaneCollection
     Friend WithEvents Application As Microsoft.Office.Interop.Outlook.Application
     Private mRibbonUI As LordaLiaRibbon
-    Private moDL As LordaLiaFunctions.LordaliaOutlook
+    Friend moDL As LordaLiaFunctions.LordaliaOutlook
 
     <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never), _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute()> _
