@@ -328,14 +328,14 @@ Public NotInheritable Class ThisAddIn
 
 
     Private Sub btnSaveLordaLiaMail_Click _
-        (ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+        (ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles btnSaveLordaLiaMail.Click
         ' Every command except About writes this process's marker before calling into moDL.
         SetWLActive()
         moDL.SaveMailToLordalia()
     End Sub
 
     Private Sub btnAbout_Click _
-      (ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+      (ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles btnAbout.Click
         ' About refreshes the search path instead of writing the marker.
         SetAddinLocation()
         moDL.About()
