@@ -186,7 +186,7 @@ Public NotInheritable Class ThisAddIn
         Try
             ' Invalidate makes the ribbon query its callbacks for this control again. A failure is
             ' swallowed so it never reaches Outlook's event.
-            mRibbonUI.Invalidate("FindInLordalia")
+            mRibbonUI.Invalidate("FindInLordaLia")
         Catch ex As Exception
 
         End Try
