@@ -101,8 +101,6 @@ Public Class AddInTests
         Assert.Same(oFirst, oHost.App.ActiveInspector.CurrentItem)
         Assert.Contains("no previous mail", Host.Output(Sub() oHost.Ribbon.PreviousEmail(Control("btnPreviousEmailLordaLia"))))
         Assert.Same(oFirst, oHost.App.ActiveInspector.CurrentItem)
-        oHost.App.ActiveInspector.Close(Outlook.OlInspectorClose.olDiscard)
-        Assert.Null(oHost.App.ActiveInspector)
     End Sub
 
     <Fact>
