@@ -26,7 +26,7 @@ Module Program
             Console.WriteLine("Usage: Example MAILDIRECTORY [OUTLOOKVERSION]")
             Return 1
         End If
-        moApp = New Outlook.Application(If(args.Length > 1, args(1), "16.0.0.0"), "Inbox")
+        moApp = New Outlook.Application(If(args.Length > 1, args(1), "16.0.0.0"))
         For Each sFile As String In IO.Directory.GetFiles(args(0), "*.txt").OrderBy(Function(s) s)
             Dim sLines() As String = IO.File.ReadAllLines(sFile)
             Dim oMail As Outlook.MailItem = moApp.ActiveExplorer.CurrentFolder.Items.Add()

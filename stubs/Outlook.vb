@@ -28,9 +28,9 @@ Namespace Microsoft.Office.Interop.Outlook
         Private ReadOnly moInspectors As New List(Of Inspector)
 
         ''' <summary>Outlook of that version, with one explorer showing one empty folder.</summary>
-        Public Sub New(ByVal sVersion As String, ByVal sFolderName As String)
+        Public Sub New(ByVal sVersion As String)
             Version = sVersion
-            Explorers.Add(New Folder(Me, sFolderName))
+            Explorers.Add(New Folder(Me))
         End Sub
 
         Public ReadOnly Property Version As String
@@ -131,12 +131,10 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Folder
-        Public Sub New(ByVal oApplication As Application, ByVal sName As String)
-            Name = sName
+        Friend Sub New(ByVal oApplication As Application)
             Items = New Items(oApplication, Me)
         End Sub
 
-        Public ReadOnly Property Name As String
         Public ReadOnly Property Items As Items
     End Class
 

@@ -24,7 +24,7 @@ Public Class Host
     Public Sub New(ByVal sVersion As String)
         Environment.SetEnvironmentVariable("LORDALIA_STORE", Store)
         Environment.SetEnvironmentVariable("LORDALIA_BRANDING", "CalveTra")
-        App = New Outlook.Application(sVersion, "Inbox")
+        App = New Outlook.Application(sVersion)
         AddIn = New ThisAddIn(New Microsoft.Office.Tools.Outlook.Factory, App)
         AddIn.Load()
         Ribbon = CType(AddIn.RequestRibbon(), LordaLiaRibbon)
