@@ -110,12 +110,13 @@ Namespace LordaLiaFunctions
                 oMail = oMails(0)
             End If
             Dim lngDocID As Integer = GetDocID(oMail)
+            Dim sFile As String = DocumentFile(lngDocID)
             If lngDocID = 0 Then
                 Console.WriteLine("""" & oMail.Subject & """ is not filed.")
-            ElseIf Not IO.File.Exists(DocumentFile(lngDocID)) Then
+            ElseIf Not IO.File.Exists(sFile) Then
                 Console.WriteLine("Document " & lngDocID & " is not found.")
             Else
-                Console.WriteLine("Document " & lngDocID & ": " & DocumentFile(lngDocID) & ": " & IO.File.ReadAllLines(DocumentFile(lngDocID))(0))
+                Console.WriteLine("Document " & lngDocID & ": " & sFile & ": " & IO.File.ReadAllLines(sFile)(0))
             End If
         End Sub
 
