@@ -557,15 +557,15 @@ Public NotInheritable Class ThisAddIn
 
     ''' <summary>
     ''' Appends sPath only if it is not already present. The check is case-insensitive and includes
-    ''' the trailing ";". The value is built from the machine-level PATH and written only to this
-    ''' process's PATH, so nothing outlives the process. Example: machine "C:\A;C:\B" plus
-    ''' "C:\Addin" gives a process PATH of "C:\A;C:\B;C:\Addin". An empty sPath changes nothing.
+    ''' the trailing ";". The value is built from this process's PATH and written only to it, so
+    ''' nothing outlives the process. Example: process "C:\A;C:\B" plus "C:\Addin" gives a
+    ''' process PATH of "C:\A;C:\B;C:\Addin". An empty sPath changes nothing.
     ''' </summary>
     Private Sub AddPathToEnvPath(ByVal sPath As String)
         Try
             If sPath <> "" Then
                 Dim strNewPath As String
-                strNewPath = Environment.GetEnvironmentVariable("PATH", EnvironmentVariableTarget.Machine)
+                strNewPath = Environment.GetEnvironmentVariable("PATH", EnvironmentVariableTarget.Process)
                 ' The ";" both separates the new entry and lets the last existing entry match in
                 ' the search below.
                 strNewPath = strNewPath & ";"

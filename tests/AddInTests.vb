@@ -20,6 +20,7 @@ Public Class AddInTests
         Host.InNewDomain("16.0.0.0")
         Assert.False(IO.File.Exists(Host.Marker))
         Assert.Contains(IO.Path.GetDirectoryName(New Uri(GetType(ThisAddIn).Assembly.CodeBase).LocalPath), Environment.GetEnvironmentVariable("PATH"))
+        Assert.StartsWith("/usr/bin;", Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
     <Fact>
