@@ -284,8 +284,8 @@ Public NotInheritable Class ThisAddIn
         Dim toolbar As Microsoft.Office.Core.CommandBar
 
         ActiveExplorer = Application.ActiveExplorer
-        toolbars = ActiveExplorer.CommandBars
         Try
+            toolbars = ActiveExplorer.CommandBars
             ' The last argument marks the toolbar as temporary, so Outlook does not keep it
             ' between sessions.
             toolbar = toolbars.Add("LordaLiaWD", Microsoft.Office.Core.MsoBarPosition.msoBarTop, False, True)
