@@ -57,7 +57,7 @@ Public Class LordaLiaRibbon
         oBtn = oGrp.SelectSingleNode("c:button[@id=""btnExTrawl""]", oNsMgr)
         SetButtonBranding(oBtn, sBranding)
         Dim oattr As XmlAttribute = CType(oGrp.Attributes.GetNamedItem("label"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
 
         oTab = oRibbon.SelectSingleNode("c:tab[@idMso=""TabReadMessage""]", oNsMgr)
         oGrp = oTab.SelectSingleNode("c:group", oNsMgr)
@@ -73,7 +73,7 @@ Public Class LordaLiaRibbon
         SetButtonBranding(oBtn, sBranding)
 
         oattr = CType(oGrp.Attributes.GetNamedItem("label"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
 
 
         oTab = oRibbon.SelectSingleNode("c:tab[@idMso=""TabNewMailMessage""]", oNsMgr)
@@ -83,7 +83,7 @@ Public Class LordaLiaRibbon
         oBtn = oGrp.SelectSingleNode("c:button[@id=""btnNewAboutLordalia""]", oNsMgr)
         SetButtonBranding(oBtn, sBranding)
         oattr = CType(oGrp.Attributes.GetNamedItem("label"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
 
         oRibbon = xmlDoc.SelectSingleNode("//c:contextMenus", oNsMgr)
         oRibbon = oRibbon.SelectSingleNode("c:contextMenu[@idMso=""ContextMenuMailItem""]", oNsMgr)
@@ -105,15 +105,15 @@ Public Class LordaLiaRibbon
         oattr = CType(oButton.Attributes.GetNamedItem("label"), XmlAttribute)
         ' Replace is case-sensitive, so only the exact spelling "LordaLia" is rebranded;
         ' "Lordalia" in the same text is left unchanged.
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
         oattr = CType(oButton.Attributes.GetNamedItem("screentip"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
         oattr = CType(oButton.Attributes.GetNamedItem("supertip"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
         oattr = CType(oButton.Attributes.GetNamedItem("description"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
         oattr = CType(oButton.Attributes.GetNamedItem("image"), XmlAttribute)
-        oattr.Value = Replace(CType(oattr.Value, String), "LordaLia", sBranding, , , CompareMethod.Binary)
+        oattr.Value = Replace(oattr.Value, "LordaLia", sBranding, , , CompareMethod.Binary)
 
     End Sub
 
@@ -194,7 +194,7 @@ Public Class LordaLiaRibbon
             Case "FindInLordaLia", "btnReadFindInLordalia"
                 Return CType(FindInLordaliaEnabled(), Boolean)
             Case "TestLordalia"
-                Return CType(TestLordaliaEnabled(), Boolean)
+                Return TestLordaliaEnabled()
             Case Else
         End Select
         Return True
@@ -212,7 +212,7 @@ Public Class LordaLiaRibbon
 
     Private Function TestLordaliaEnabled() As Boolean
 
-        Return CType(bTestMode, Boolean)
+        Return bTestMode
 
     End Function
 
@@ -246,7 +246,7 @@ Public Class LordaLiaRibbon
 
             If Not (oSelection Is Nothing) Then
                 ' Zero or several selected items disable the search.
-                If Not (oSelection.Count = 1) Then Return CType(False, Object)
+                If Not (oSelection.Count = 1) Then Return False
                 Try
                     ' Selection is 1-based. A selected item that is not a MailItem fails the cast
                     ' and leaves oMailItem Nothing, which disables the button.
@@ -268,7 +268,7 @@ Public Class LordaLiaRibbon
 
         ' Check that the Selected item is indeed an email ...
         If oMailItem Is Nothing Then
-            Return CType(False, Object)
+            Return False
         End If
 
         ' See whether the item is Shared with LordaLia ...
@@ -283,7 +283,7 @@ Public Class LordaLiaRibbon
             End If
         Catch ex As Exception
         End Try
-        If oProp Is Nothing Then Return CType(False, Object)
+        If oProp Is Nothing Then Return False
 
         lngDocID = 0
         Try
@@ -293,9 +293,9 @@ Public Class LordaLiaRibbon
         Catch ex As Exception
             lngDocID = 0
         End Try
-        If lngDocID = 0 Then Return CType(False, Object)
+        If lngDocID = 0 Then Return False
 
-        Return CType(True, Object)
+        Return True
 
     End Function
 
