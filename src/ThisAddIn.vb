@@ -588,9 +588,7 @@ Public NotInheritable Class ThisAddIn
         If IsWLActive() = 0 Then
             Try
 
-                Dim currentProcess As System.Diagnostics.Process
-                currentProcess = System.Diagnostics.Process.GetCurrentProcess()
-                Dim intProcessId As Integer = currentProcess.Id
+                Dim intProcessId As Integer = System.Diagnostics.Process.GetCurrentProcess().Id
                 ' The file is written as UTF-8 with a byte order mark. ReadAllText strips the
                 ' mark, so the comparison in IsWLActive still matches.
                 System.IO.File.WriteAllText(IO.Path.GetTempPath() & "WLOffice" & intProcessId.ToString & ".txt", "NOutlookAddin2010", System.Text.Encoding.UTF8)
@@ -603,9 +601,7 @@ Public NotInheritable Class ThisAddIn
 
     Public Sub SetWLInActive()
         Try
-            Dim currentProcess As System.Diagnostics.Process
-            currentProcess = System.Diagnostics.Process.GetCurrentProcess()
-            Dim intProcessId As Integer = currentProcess.Id
+            Dim intProcessId As Integer = System.Diagnostics.Process.GetCurrentProcess().Id
             System.IO.File.Delete(IO.Path.GetTempPath() & "WLOffice" & intProcessId.ToString & ".txt")
         Catch ex As Exception
 
@@ -617,11 +613,9 @@ Public NotInheritable Class ThisAddIn
     ''' empty, 1 when it holds this add-in's text, and 2 for any other text.
     ''' </summary>
     Public Function IsWLActive() As Integer
-        Dim currentProcess As System.Diagnostics.Process
         Dim intProcessId As Integer
         Try
-            currentProcess = System.Diagnostics.Process.GetCurrentProcess()
-            intProcessId = currentProcess.Id
+            intProcessId = System.Diagnostics.Process.GetCurrentProcess().Id
         Catch ex As Exception
             Return 0
         End Try
