@@ -396,7 +396,7 @@ Public NotInheritable Class ThisAddIn
         Dim strManifestName As String
         Dim objSubKey As Microsoft.Win32.RegistryKey
         Dim objNextSubKey As Microsoft.Win32.RegistryKey
-        Dim colValueNames() As String
+        Dim colSubKeyNames() As String
         Dim intMark As Integer
         Dim strDirectory As String = ""
         Dim strAssemblyName As String = ""
@@ -514,8 +514,8 @@ Public NotInheritable Class ThisAddIn
         End If
         ' Each subkey whose "manifest" value contains "<assembly name>.vsto", ignoring case, adds
         ' its folder to PATH. Several matches can each add a folder.
-        colValueNames = objSubKey.GetSubKeyNames
-        For Each strKeyname In colValueNames
+        colSubKeyNames = objSubKey.GetSubKeyNames
+        For Each strKeyname In colSubKeyNames
             objNextSubKey = Nothing
             Try
                 objNextSubKey = objSubKey.OpenSubKey(strKeyname, Microsoft.Win32.RegistryKeyPermissionCheck.ReadSubTree)
